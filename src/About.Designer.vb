@@ -23,7 +23,7 @@ Partial Class About
         '
         Me.Label1.Font = New System.Drawing.Font("Microsoft Sans Serif", 15.75!, System.Drawing.FontStyle.Regular)
         Me.Label1.Location = New System.Drawing.Point(16, 24)
-        Me.Label1.Size = New System.Drawing.Size(200, 24)
+        Me.Label1.Size = New System.Drawing.Size(200, 25)
         Me.Label1.Text = "PlusCalc"
         Me.Label1.TextAlign = System.Drawing.ContentAlignment.TopCenter
         '

@@ -18,6 +18,7 @@ Public Class BaseButton
         penLight = New Pen(cLight)
         penDark = New Pen(cDark)
         Me.fontSize = fontSize
+        tFont = New Font("Tahoma", fontSize, FontStyle.Bold)
     End Sub
 
 

@@ -19,6 +19,7 @@ Partial Class KCalc
     Friend WithEvents statusPanel As System.Windows.Forms.Panel
     Friend WithEvents funCatChooser As System.Windows.Forms.Panel
     Friend WithEvents About As System.Windows.Forms.MenuItem
+    Friend WithEvents mnuCopy As System.Windows.Forms.MenuItem
     Private Sub InitializeComponent()
         Dim resources As System.Resources.ResourceManager = New System.Resources.ResourceManager(GetType(KCalc))
         Me.result = New System.Windows.Forms.TextBox
@@ -28,6 +29,7 @@ Partial Class KCalc
         Me.keyPadChooser = New System.Windows.Forms.Panel
         Me.MainMenu = New System.Windows.Forms.MainMenu
         Me.About = New System.Windows.Forms.MenuItem
+        Me.mnuCopy = New System.Windows.Forms.MenuItem
         Me.mathPanel = New System.Windows.Forms.Panel
         Me.statusPanel = New System.Windows.Forms.Panel
         Me.lblBase = New System.Windows.Forms.Label
@@ -68,11 +70,16 @@ Partial Class KCalc
         '
         'MainMenu
         '
+        Me.MainMenu.MenuItems.Add(Me.mnuCopy)
         Me.MainMenu.MenuItems.Add(Me.About)
         '
         'About
         '
         Me.About.Text = "About"
+        '
+        'mnuCopy
+        '
+        Me.mnuCopy.Text = "Copy"
         '
         'mathPanel
         '
@@ -92,7 +99,7 @@ Partial Class KCalc
         Me.lblBase.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Regular)
         Me.lblBase.ForeColor = System.Drawing.Color.Lime
         Me.lblBase.Location = New System.Drawing.Point(48, 1)
-        Me.lblBase.Size = New System.Drawing.Size(32, 12)
+        Me.lblBase.Size = New System.Drawing.Size(32, 14)
         Me.lblBase.Text = "Base"
         '
         'lblAngle
@@ -100,7 +107,7 @@ Partial Class KCalc
         Me.lblAngle.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Regular)
         Me.lblAngle.ForeColor = System.Drawing.Color.Lime
         Me.lblAngle.Location = New System.Drawing.Point(8, 1)
-        Me.lblAngle.Size = New System.Drawing.Size(32, 12)
+        Me.lblAngle.Size = New System.Drawing.Size(32, 14)
         Me.lblAngle.Text = "Angle"
         '
         'funCatChooser
@@ -118,6 +125,7 @@ Partial Class KCalc
         Me.Controls.Add(Me.expression)
         Me.Controls.Add(Me.numeric)
         Me.Controls.Add(Me.result)
+        Me.ClientSize = New System.Drawing.Size(240, 269)
         Me.Icon = CType(resources.GetObject("$this.Icon"), System.Drawing.Icon)
         Me.Menu = Me.MainMenu
         Me.Text = "PlusCalc"

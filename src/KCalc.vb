@@ -648,13 +648,16 @@ Public Class KCalc
         ' Returns the selected text of result when the sender is result, otherwise that of
         ' expression.
         If sender Is result Then
-            Return result.Text.Substring(Me.result.SelectionStart, Me.result.SelectionLength)
+            ' Under Mono the multiline history's SelectionLength counts each line break as more
+            ' characters than Text holds, so its SelectedText is read instead.
+            Return result.SelectedText
         Else
             Return expression.Text.Substring(Me.expression.SelectionStart, Me.expression.SelectionLength)
         End If
     End Function
-    Private Sub mnuCopy_Click(ByVal sender As Object, ByVal e As System.EventArgs)
-        Dim txt As String = getTextFromControl(sender)
+    Private Sub mnuCopy_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuCopy.Click
+        Dim txt As String = getTextFromControl(ActiveControl)
+        Clipboard.SetDataObject(txt)
 
     End Sub
     Private Sub expression_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles expression.KeyDown

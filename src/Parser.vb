@@ -296,7 +296,7 @@ Public Class Parser
   End Sub
 
   Public Function parse(ByRef vartable As Hashtable) As SyntaxBase
-    varTable = vartable
+    Me.varTable = vartable
     Dim parsePos As Int64 = 0
     Dim x As SyntaxBase = parseExpr(0, tknList, parsePos)
     ' Tokens left over after a full expression, such as a stray ')', are rejected. An empty token

@@ -581,53 +581,63 @@ Public Class KCalc
         paintPanel(e)
         Dim linePen As Pen = New Pen(Color.White)
         e.Graphics.DrawLine(linePen, 0, 0, Me.Width, 0)
+        linePen.Dispose()
     End Sub
     Private Sub hexPanel_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles hexPanel.Paint
         paintPanel(e)
         Dim linePen As Pen = New Pen(Color.White)
         e.Graphics.DrawLine(linePen, 0, 0, Me.Width, 0)
+        linePen.Dispose()
     End Sub
     Private Sub binPanel_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles binPanel.Paint
         paintPanel(e)
         Dim linePen As Pen = New Pen(Color.White)
         e.Graphics.DrawLine(linePen, 0, 0, Me.Width, 0)
+        linePen.Dispose()
     End Sub
     Private Sub octPanel_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles octPanel.Paint
         paintPanel(e)
         Dim linePen As Pen = New Pen(Color.White)
         e.Graphics.DrawLine(linePen, 0, 0, Me.Width, 0)
+        linePen.Dispose()
     End Sub
     Private Sub alphaPanel_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles alphaPanel.Paint
         paintPanel(e)
         Dim linePen As Pen = New Pen(Color.White)
         e.Graphics.DrawLine(linePen, 0, 0, Me.Width, 0)
+        linePen.Dispose()
     End Sub
     Private Sub mathPanel_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles mathPanel.Paint
         paintPanel(e)
         Dim linePen As Pen = New Pen(Color.White)
         e.Graphics.DrawLine(linePen, 0, 0, Me.Width, 0)
+        linePen.Dispose()
     End Sub
 
     Private Sub compPanel_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles compPanel.Paint
         paintPanel(e)
         Dim linePen As Pen = New Pen(Color.White)
         e.Graphics.DrawLine(linePen, 0, 0, Me.Width, 0)
+        linePen.Dispose()
     End Sub
     Private Sub keyPadChooser_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles keyPadChooser.Paint
         paintPanel(e)
         Dim linePen As Pen = New Pen(Color.White)
         e.Graphics.DrawLine(linePen, 0, 0, Me.Width, 0)
+        linePen.Dispose()
     End Sub
     Private Sub funCatChooser_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles funCatChooser.Paint
         paintPanel(e)
         Dim linePen As Pen = New Pen(Color.White)
         e.Graphics.DrawLine(linePen, 0, 0, Me.Width, 0)
+        linePen.Dispose()
     End Sub
     Private Sub statusPanel_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles statusPanel.Paint
         Dim linePen As Pen = New Pen(Color.White)
         e.Graphics.DrawLine(linePen, 0, 0, Me.Width, 0)
         e.Graphics.DrawLine(linePen, 0, 0, 0, Me.Height)
         e.Graphics.DrawLine(linePen, Me.Width - 1, 0, Me.Width - 1, Me.Height)
+        linePen.Dispose()
     End Sub
     Private Sub KCalc_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
         Dim myBrush As SolidBrush = New SolidBrush(Color.FromArgb(75, 75, 75))
@@ -638,11 +648,14 @@ Public Class KCalc
         e.Graphics.DrawLine(linePen, 0, Me.navigate.Location.Y, 0, 0)
         e.Graphics.DrawLine(linePen, 0, 0, Me.Width, 0)
         e.Graphics.DrawLine(linePen, Me.Width - 1, 0, Me.Width - 1, Me.navigate.Location.Y)
+        myBrush.Dispose()
+        linePen.Dispose()
     End Sub
     Private Sub navigate_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles navigate.Paint
         paintPanel(e)
         Dim linePen As Pen = New Pen(Color.White)
         e.Graphics.DrawLine(linePen, 0, 0, Me.Width, 0)
+        linePen.Dispose()
     End Sub
     Private Function getTextFromControl(ByVal sender As Object) As String
         ' Returns the selected text of result when the sender is result, otherwise that of

@@ -34,6 +34,7 @@ Public Class Lexer
     Private strString As String
 
     Private pushedPos As Integer
+    Private pushedColumn, pushedLine As Integer
 
     Private symbols As String
     Private eolComment As String
@@ -88,15 +89,19 @@ Public Class Lexer
     End Function
 
     ''' <summary>
-    ''' There is one saved slot, so a second push overwrites the first. popPos restores strPos only,
-    ''' not the line or column.
+    ''' There is one saved slot, so a second push overwrites the first. popPos restores strPos with
+    ''' the line and column.
     ''' </summary>
     Private Function pushPos()
         pushedPos = strPos
+        pushedColumn = currentColumn
+        pushedLine = currentLine
     End Function
 
     Private Function popPos()
         strPos = pushedPos
+        currentColumn = pushedColumn
+        currentLine = pushedLine
     End Function
 
 
@@ -171,14 +176,19 @@ Public Class Lexer
                     Else
                         Dim buffer As System.Text.StringBuilder
                         buffer = New System.Text.StringBuilder
+                        Dim markers As String() = {eolComment, commentStart, commentEnd}
 
+                        ' A run stops before a comment marker that follows it, unless the run so
+                        ' far begins that marker, so "+/*" gives "+" and "/*".
                         Do
                             buffer.Append(cc)
                             cc = nextChar()
                         Loop Until buffer.ToString = commentStart _
                         OrElse buffer.ToString = commentEnd _
                         OrElse symbols.IndexOf(cc) = -1 OrElse cc = ")" _
-                        OrElse cc = "(" OrElse cc = ""
+                        OrElse cc = "(" OrElse cc = "" _
+                        OrElse (Not Array.Exists(markers, Function(m) m.StartsWith(buffer.ToString)) _
+                        AndAlso Array.Exists(markers, Function(m) strString.Substring(strPos - 1).StartsWith(m)))
 
                         ' The LF is left in cc, so it is handled as whitespace on the next pass.
                         If buffer.ToString.StartsWith(eolComment) Then
@@ -233,8 +243,9 @@ Public Class Lexer
                         Or ((cc = "+") Or (cc = "-")) And (Not waa)) Or ((lastSymbol = TTokenType.lexSymbol) And (Not cc = "+") And (Not cc = "-")) Or (lastSymbol = TTokenType.lexString) Then Exit Do
 
 
-                        ' In HEX mode, a letter not listed here means this run is a word rather
-                        ' than a number.
+                        ' In HEX mode, a letter not listed here after a leading A-F means this run
+                        ' is a word rather than a number; after a leading digit it stays in the
+                        ' number.
                         If (lastSymbol = TTokenType.lexWord) _
                         And (Not cc.ToUpper = "E") _
                         And (Not cc.ToUpper = "X") _
@@ -245,6 +256,7 @@ Public Class Lexer
                         And (Not cc.ToUpper = "D") _
                         And (Not cc.ToUpper = "E") _
                         And (Not cc.ToUpper = "F") _
+                        And "ABCDEF".Contains(lastchar) _
                         And numBase = NumberBase.HEX Then
                             lla = True
                             Exit Do
@@ -285,7 +297,7 @@ Public Class Lexer
                     If lct.tokenType = TTokenType.lexSymbol AndAlso lct.value = commentEnd Then Exit Do
                     ltmp += 1
                 Loop Until ltmp >= result.Count
-                result.RemoveRange(startToken, ltmp - startToken + 1)
+                result.RemoveRange(startToken, Math.Min(ltmp + 1, result.Count) - startToken)
                 ltmp = startToken
             Else
                 ltmp += 1

@@ -49,6 +49,8 @@ Public Class KCalcTests
         Assert.Equal("Deg", k.lblAngle.Text)
         Assert.Equal("Dec", k.lblBase.Text)
         Assert.Equal(16, k.Icon.Width)
+        Dim tFont As FieldInfo = GetType(BaseButton).GetField("tFont", BindingFlags.NonPublic Or BindingFlags.Instance)
+        Assert.Equal(8, CType(tFont.GetValue(k.navButton(0)), Font).Size)
     End Sub
 
     <Fact>

@@ -22,6 +22,8 @@ Public Class RuleTests
     <InlineData("1E-2", Lexer.NumberBase.DEC, 0.01)>
     <InlineData("1+2 // 5", Lexer.NumberBase.DEC, 3)>
     <InlineData("1+ /* 5 */ 2", Lexer.NumberBase.DEC, 3)>
+    <InlineData("1+/* 5 */2", Lexer.NumberBase.DEC, 3)>
+    <InlineData("1+2 /* 5", Lexer.NumberBase.DEC, 3)>
     <InlineData("Cos(0)", Lexer.NumberBase.HEX, 1)>
     <InlineData("B+1", Lexer.NumberBase.DEC, 1)>
     Public Sub ExpressionsFollowTheRules(ByVal text As String, ByVal base As Lexer.NumberBase, ByVal expected As Double)
@@ -33,6 +35,7 @@ Public Class RuleTests
     <InlineData("Foo(1)", Lexer.NumberBase.DEC, "Unknown function")>
     <InlineData("Sin(1,2)", Lexer.NumberBase.DEC, "invalid number of arguments")>
     <InlineData("12", Lexer.NumberBase.BIN, "Digit larger than allowed for base")>
+    <InlineData("1G", Lexer.NumberBase.HEX, "string ""G""")>
     <InlineData("1+2)", Lexer.NumberBase.DEC, "Syntax error")>
     <InlineData("3 = 4", Lexer.NumberBase.DEC, "Assignment to non variable")>
     Public Sub ErrorsNameTheirCause(ByVal text As String, ByVal base As Lexer.NumberBase, ByVal message As String)

@@ -110,14 +110,14 @@ Public Class Lexer
     ''' empty string counts as a symbol because IndexOf("") is 0.
     ''' </summary>
     Private Function charIs(ByVal ch As String) As TTokenType
-        Dim tmpPFNIN As Boolean = forceNextIsNotNumber
+        Dim wasForced As Boolean = forceNextIsNotNumber
         forceNextIsNotNumber = False
         If ch = """" OrElse ch = "'" Then Return TTokenType.lexString
         If symbols.IndexOf(ch) <> -1 Then Return TTokenType.lexSymbol
         If ch = " " OrElse ch = ControlChars.Tab OrElse ch = vbCr OrElse ch = vbLf Then Return TTokenType.lexSpace
         ' Only uppercase A-F count as hex digits.
         If IsNumeric(ch) OrElse (ch = ".") _
-        OrElse ((numBase = Lexer.NumberBase.HEX) And (Not tmpPFNIN) _
+        OrElse ((numBase = Lexer.NumberBase.HEX) And (Not wasForced) _
         And ((ch = "A") Or (ch = "B") Or (ch = "C") _
              Or (ch = "D") Or (ch = "E") Or (ch = "F"))) _
         Then Return TTokenType.lexNumber
@@ -126,19 +126,18 @@ Public Class Lexer
 
     Public Function analyse() As ArrayList
         Dim result As New ArrayList
-        Dim cc, lastchar As String
-        Dim lastSymbol As Integer
-        Dim currentLine, currentColumn As Integer
+        Dim cc, firstChar As String
+        Dim nextType As TTokenType
+        Dim startLine, startColumn As Integer
 
-        Dim ltmp As Long
-        Dim lct As Lexer.Token
+        Dim index As Long
+        Dim current As Lexer.Token
 
         cc = nextChar()
         Do
-            ' The token's position is taken before its first character is consumed. These locals
-            ' shadow the fields.
-            currentColumn = Me.currentColumn
-            currentLine = Me.currentLine
+            ' The token's position is taken before its first character is consumed.
+            startColumn = Me.currentColumn
+            startLine = Me.currentLine
             Select Case charIs(cc)
 
                 Case TTokenType.lexString
@@ -164,14 +163,14 @@ Public Class Lexer
                         buffer.Append(cc)
                     Loop Until token Or cc = ""
 
-                    result.Add(New Token(TTokenType.lexString, buffer.ToString, currentColumn, currentLine))
+                    result.Add(New Token(TTokenType.lexString, buffer.ToString, startColumn, startLine))
                     cc = nextChar()
 
                 Case TTokenType.lexSymbol
                     ' Parentheses are always single tokens, so "((" gives two. Other symbol
                     ' characters merge greedily, so "<=" stays one token.
                     If cc = "(" OrElse cc = ")" Then
-                        result.Add(New Token(TTokenType.lexSymbol, cc.ToString, currentColumn, currentLine))
+                        result.Add(New Token(TTokenType.lexSymbol, cc.ToString, startColumn, startLine))
                         cc = nextChar()
                     Else
                         Dim buffer As System.Text.StringBuilder
@@ -196,7 +195,7 @@ Public Class Lexer
                                 cc = nextChar()
                             End While
                         Else
-                            result.Add(New Token(TTokenType.lexSymbol, buffer.ToString, currentColumn, currentLine))
+                            result.Add(New Token(TTokenType.lexSymbol, buffer.ToString, startColumn, startLine))
                         End If
                     End If
 
@@ -215,38 +214,38 @@ Public Class Lexer
                         buffer.Append(cc)
                         cc = nextChar()
                     Loop While charIs(cc) = TTokenType.lexWord AndAlso cc <> ""
-                    result.Add(New Token(TTokenType.lexWord, buffer.ToString, currentColumn, currentLine))
+                    result.Add(New Token(TTokenType.lexWord, buffer.ToString, startColumn, startLine))
 
 
                 Case TTokenType.lexNumber
                     pushPos()
 
                     Dim str As String, buffer As System.Text.StringBuilder
-                    Dim waa, lla As Boolean
-                    lastchar = cc
+                    Dim afterE, isWord As Boolean
+                    firstChar = cc
                     buffer = New System.Text.StringBuilder
-                    waa = False
-                    lla = False
+                    afterE = False
+                    isWord = False
 
                     Do
                         buffer.Append(cc)
                         cc = nextChar()
 
-                        ' waa lets a + or - right after an E stay in the number as an exponent
+                        ' afterE lets a + or - right after an E stay in the number as an exponent
                         ' sign, as in 1e-5.
-                        lastSymbol = charIs(cc)
+                        nextType = charIs(cc)
 
-                        If cc.ToUpper = "E" Then waa = True
-                        If (waa) And (lastSymbol = TTokenType.lexNumber) Then waa = False
+                        If cc.ToUpper = "E" Then afterE = True
+                        If (afterE) And (nextType = TTokenType.lexNumber) Then afterE = False
 
-                        If ((lastSymbol = TTokenType.lexSpace) _
-                        Or ((cc = "+") Or (cc = "-")) And (Not waa)) Or ((lastSymbol = TTokenType.lexSymbol) And (Not cc = "+") And (Not cc = "-")) Or (lastSymbol = TTokenType.lexString) Then Exit Do
+                        If ((nextType = TTokenType.lexSpace) _
+                        Or ((cc = "+") Or (cc = "-")) And (Not afterE)) Or ((nextType = TTokenType.lexSymbol) And (Not cc = "+") And (Not cc = "-")) Or (nextType = TTokenType.lexString) Then Exit Do
 
 
                         ' In HEX mode, a letter not listed here after a leading A-F means this run
                         ' is a word rather than a number; after a leading digit it stays in the
                         ' number.
-                        If (lastSymbol = TTokenType.lexWord) _
+                        If (nextType = TTokenType.lexWord) _
                         And (Not cc.ToUpper = "E") _
                         And (Not cc.ToUpper = "X") _
                         And (Not cc.ToUpper = "O") _
@@ -256,9 +255,9 @@ Public Class Lexer
                         And (Not cc.ToUpper = "D") _
                         And (Not cc.ToUpper = "E") _
                         And (Not cc.ToUpper = "F") _
-                        And "ABCDEF".Contains(lastchar) _
+                        And "ABCDEF".Contains(firstChar) _
                         And numBase = NumberBase.HEX Then
-                            lla = True
+                            isWord = True
                             Exit Do
                         End If
 
@@ -266,9 +265,9 @@ Public Class Lexer
 
                     ' Scanning goes back to just after the first character. The force flag then
                     ' makes a leading A-F lex as a word instead of a number.
-                    If lla Then
+                    If isWord Then
                         forceNextIsNotNumber = True
-                        cc = lastchar
+                        cc = firstChar
                         popPos()
                     Else
                         str = buffer.ToString.Trim()
@@ -277,7 +276,7 @@ Public Class Lexer
                         If numBase = Lexer.NumberBase.BIN And Not str.StartsWith("0b") Then str = "0b" + str
                         If numBase = Lexer.NumberBase.HEX And Not str.StartsWith("0x") Then str = "0x" + str
                         If numBase = Lexer.NumberBase.OCT And Not str.StartsWith("0o") Then str = "0o" + str
-                        result.Add(New Token(TTokenType.lexNumber, str, currentColumn, currentLine))
+                        result.Add(New Token(TTokenType.lexNumber, str, startColumn, startLine))
                     End If
 
             End Select
@@ -286,21 +285,21 @@ Public Class Lexer
         ' This removes each commentStart token through the first following commentEnd, inclusive.
         ' An unclosed comment removes everything to the end. Text inside was already tokenised, so
         ' a quote within a comment still forms a string token.
-        ltmp = 0
-        While ltmp < result.Count
-            lct = result.Item(ltmp)
-            If lct.tokenType = TTokenType.lexSymbol AndAlso lct.value = commentStart Then
+        index = 0
+        While index < result.Count
+            current = result.Item(index)
+            If current.tokenType = TTokenType.lexSymbol AndAlso current.value = commentStart Then
                 Dim startToken As Long
-                startToken = ltmp
+                startToken = index
                 Do
-                    lct = result.Item(ltmp)
-                    If lct.tokenType = TTokenType.lexSymbol AndAlso lct.value = commentEnd Then Exit Do
-                    ltmp += 1
-                Loop Until ltmp >= result.Count
-                result.RemoveRange(startToken, Math.Min(ltmp + 1, result.Count) - startToken)
-                ltmp = startToken
+                    current = result.Item(index)
+                    If current.tokenType = TTokenType.lexSymbol AndAlso current.value = commentEnd Then Exit Do
+                    index += 1
+                Loop Until index >= result.Count
+                result.RemoveRange(startToken, Math.Min(index + 1, result.Count) - startToken)
+                index = startToken
             Else
-                ltmp += 1
+                index += 1
             End If
 
         End While

@@ -311,7 +311,7 @@ Public Class Parser
   'Parst einen Integer-String in beliebigen Zahlensystemen
   'Kann nur positive Ganzzahlen verarbeiten
   Private Function parseNumeric(ByVal number As String, ByVal base As Integer) As Double
-    Dim de As Double = 0
+    Dim value As Double = 0
     Dim digit As Integer
 
     Dim pos As Integer = 0
@@ -322,11 +322,11 @@ Public Class Parser
       If digit >= base Then
         Throw New Exception("Digit larger than allowed for base")
       End If
-      de += Math.Pow(base, pos) * digit
+      value += Math.Pow(base, pos) * digit
       pos += 1
     Next
 
-    Return de
+    Return value
   End Function
 
   Private Function parseExpr(ByVal prio As Integer, ByVal tkn As ArrayList, ByRef tokenPos As Int64) As SyntaxBase
@@ -473,7 +473,6 @@ Public Class Parser
     If tokenPos >= tkn.Count Then
       Return Nothing
     End If
-    Dim nops As Hashtable = CType(op.Clone(), Hashtable)
     Dim p As Int64 = tokenPos
     Dim x As SyntaxBase = parseExpr(prio + 1, tkn, p)
     ' The left operand must consume at least one token; otherwise no operator is looked for and x
@@ -504,10 +503,10 @@ Public Class Parser
       Return Nothing
     End If
     If op.ContainsKey(CType(tkn(CInt(tokenPos)), Lexer.Token).value.ToUpper) Then
-      Dim bt As BinaryOperator = CType(op(CType(tkn(CInt(tokenPos)), Lexer.Token).value.ToUpper), BinaryOperator)
+      Dim ut As UnaryOperator = CType(op(CType(tkn(CInt(tokenPos)), Lexer.Token).value.ToUpper), UnaryOperator)
       tokenPos += 1
       Dim y As SyntaxBase = parseExpr(prio + 1, tkn, tokenPos)
-      Return New TUnOp(CType(bt, UnaryOperator), y)
+      Return New TUnOp(ut, y)
     Else
       Return parseExpr(prio + 1, tkn, tokenPos)
     End If
@@ -517,7 +516,7 @@ Public Class Parser
   ''' Rotates op1(L, op2(A, B)) into op2(op1(L, A), B) when both are *, / or MOD, so 24 / 4 / 2
   ''' gives (24 / 4) / 2 = 3 instead of 24 / (4 / 2) = 12. Bracketed right operands are left alone.
   ''' </summary>
-  Private Function reAssociate1(ByVal syntaxTree As SyntaxBase) As SyntaxBase
+  Private Function reAssociateMulDiv(ByVal syntaxTree As SyntaxBase) As SyntaxBase
     If TypeOf (syntaxTree) Is TBinOp Then
       Dim t As TBinOp = CType(syntaxTree, TBinOp)
       If t.opDef = BinaryOperator.BIN_DIV Or t.opDef = BinaryOperator.BIN_MUL Or t.opDef = BinaryOperator.BIN_MOD Then
@@ -537,8 +536,8 @@ Public Class Parser
 
             ' Recursing into the new left child straightens longer chains: a / b / c / d arrives
             ' as a / ((b / c) / d) and ends as ((a / b) / c) / d.
-            t.left = reAssociate1(t.left)
-            t.right = reAssociate1(t.right)
+            t.left = reAssociateMulDiv(t.left)
+            t.right = reAssociateMulDiv(t.right)
             Return t
           End If
         End If
@@ -548,14 +547,14 @@ Public Class Parser
   End Function
 
   Private Function reAssociate(ByVal syntaxTree As SyntaxBase) As SyntaxBase
-    Return reAssociate2(reAssociate1(syntaxTree))
+    Return reAssociateAddSub(reAssociateMulDiv(syntaxTree))
   End Function
 
   ''' <summary>
   ''' Same rotation for + and -. Assignment, AND/OR/XOR and ^ are never rotated and stay
   ''' right-grouped: 2 ^ 3 ^ 2 = 2 ^ 9 = 512, and a AND b OR c groups as a AND (b OR c).
   ''' </summary>
-  Private Function reAssociate2(ByVal syntaxTree As SyntaxBase) As SyntaxBase
+  Private Function reAssociateAddSub(ByVal syntaxTree As SyntaxBase) As SyntaxBase
     If TypeOf (syntaxTree) Is TBinOp Then
       Dim t As TBinOp = CType(syntaxTree, TBinOp)
       If t.opDef = BinaryOperator.BIN_PLUS Or t.opDef = BinaryOperator.BIN_MINUS Then
@@ -573,8 +572,8 @@ Public Class Parser
             right.opDef = t.opDef
             t.opDef = op
 
-            t.left = reAssociate2(t.left)
-            t.right = reAssociate2(t.right)
+            t.left = reAssociateAddSub(t.left)
+            t.right = reAssociateAddSub(t.right)
             Return t
           End If
         End If

@@ -175,77 +175,76 @@ Public Class KCalc
         AddHandler btnList(pos).Click, AddressOf Button_Click
     End Sub
     Private Sub setupNumericKeypad()
-        For y As Integer = 0 To 4
-            For x As Integer = 0 To 3
-                ' The loop named y walks columns and the one named x walks rows. Keypad arrays
-                ' are indexed (row, column) and addButton takes the column before the row, so
-                ' the bounds must match the array shape, here 4 rows by 5 columns.
-                addButton(numeric, decButton, System.Drawing.Color.SlateGray, 10, 5, 4, 5, 5, y, x, decimalKeypad(x, y))
+        For x As Integer = 0 To 4
+            For y As Integer = 0 To 3
+                ' Keypad arrays are indexed (row, column) and addButton takes the column before
+                ' the row, so the bounds must match the array shape, here 4 rows by 5 columns.
+                addButton(numeric, decButton, System.Drawing.Color.SlateGray, 10, 5, 4, 5, 5, x, y, decimalKeypad(y, x))
             Next
         Next
     End Sub
     Private Sub setupHexKeypad()
-        For y As Integer = 0 To 5
-            For x As Integer = 0 To 3
-                addButton(hexPanel, hexButton, System.Drawing.Color.SlateGray, 10, 6, 4, 5, 5, y, x, hexKeypad(x, y))
+        For x As Integer = 0 To 5
+            For y As Integer = 0 To 3
+                addButton(hexPanel, hexButton, System.Drawing.Color.SlateGray, 10, 6, 4, 5, 5, x, y, hexKeypad(y, x))
             Next
         Next
     End Sub
     Private Sub setupBinKeypad()
-        For y As Integer = 0 To 4
-            For x As Integer = 0 To 3
-                addButton(binPanel, binButton, System.Drawing.Color.SlateGray, 10, 5, 4, 5, 5, y, x, binKeypad(x, y))
+        For x As Integer = 0 To 4
+            For y As Integer = 0 To 3
+                addButton(binPanel, binButton, System.Drawing.Color.SlateGray, 10, 5, 4, 5, 5, x, y, binKeypad(y, x))
             Next
         Next
     End Sub
     Private Sub setupOctKeypad()
-        For y As Integer = 0 To 4
-            For x As Integer = 0 To 3
-                addButton(octPanel, octButton, System.Drawing.Color.SlateGray, 10, 5, 4, 5, 5, y, x, octKeypad(x, y))
+        For x As Integer = 0 To 4
+            For y As Integer = 0 To 3
+                addButton(octPanel, octButton, System.Drawing.Color.SlateGray, 10, 5, 4, 5, 5, x, y, octKeypad(y, x))
             Next
         Next
     End Sub
     Private Sub setupAlphaKeypad()
-        For y As Integer = 0 To 6
-            For x As Integer = 0 To 3
-                addButton(alphaPanel, alphaButton, System.Drawing.Color.SlateGray, 10, 7, 4, 5, 5, y, x, alphaKeypad(x, y))
+        For x As Integer = 0 To 6
+            For y As Integer = 0 To 3
+                addButton(alphaPanel, alphaButton, System.Drawing.Color.SlateGray, 10, 7, 4, 5, 5, x, y, alphaKeypad(y, x))
             Next
         Next
     End Sub
     Private Sub setupNavigateKeypad()
-        For y As Integer = 0 To 5
-            For x As Integer = 0 To 0
-                addButton(navigate, navButton, System.Drawing.Color.SlateBlue, 8, 6, 1, 3, 3, y, x, navigateKeypad(x, y))
+        For x As Integer = 0 To 5
+            For y As Integer = 0 To 0
+                addButton(navigate, navButton, System.Drawing.Color.SlateBlue, 8, 6, 1, 3, 3, x, y, navigateKeypad(y, x))
             Next
         Next
     End Sub
     Private Sub setupChooserKeypad()
-        For y As Integer = 0 To 0
-            For x As Integer = 0 To 4
+        For x As Integer = 0 To 0
+            For y As Integer = 0 To 4
                 ' The chooser arrays are one column of five rows, so here the single column is
-                ' 0 and x runs over the rows.
-                addButton(keyPadChooser, kpButton, System.Drawing.Color.IndianRed, 8, 1, 5, 2, 5, y, x, kpChooserKeyPad(x, y))
+                ' 0 and y runs over the rows.
+                addButton(keyPadChooser, kpButton, System.Drawing.Color.IndianRed, 8, 1, 5, 2, 5, x, y, kpChooserKeyPad(y, x))
             Next
         Next
     End Sub
     Private Sub setupFunCatKeypad()
-        For y As Integer = 0 To 0
-            For x As Integer = 0 To 1
-                addButton(funCatChooser, funCatButton, System.Drawing.Color.OrangeRed, 8, 1, 2, 2, 5, y, x, funCatChooserKeyPad(x, y))
+        For x As Integer = 0 To 0
+            For y As Integer = 0 To 1
+                addButton(funCatChooser, funCatButton, System.Drawing.Color.OrangeRed, 8, 1, 2, 2, 5, x, y, funCatChooserKeyPad(y, x))
             Next
         Next
     End Sub
     Private Sub setupMathKeypad()
-        For y As Integer = 0 To 4
-            For x As Integer = 0 To 3
-                addButton(mathPanel, mathButton, System.Drawing.Color.SeaGreen, 8, 5, 4, 5, 2, y, x, mathKeypad(x, y))
+        For x As Integer = 0 To 4
+            For y As Integer = 0 To 3
+                addButton(mathPanel, mathButton, System.Drawing.Color.SeaGreen, 8, 5, 4, 5, 2, x, y, mathKeypad(y, x))
             Next
         Next
     End Sub
     Private Sub setupCompKeypad()
-        For y As Integer = 0 To 4
-            For x As Integer = 0 To 3
-                addButton(compPanel, compButton, System.Drawing.Color.SeaGreen, 8, 5, 4, 5, 2, y, x, compKeypad(x, y))
+        For x As Integer = 0 To 4
+            For y As Integer = 0 To 3
+                addButton(compPanel, compButton, System.Drawing.Color.SeaGreen, 8, 5, 4, 5, 2, x, y, compKeypad(y, x))
             Next
         Next
     End Sub
@@ -448,9 +447,9 @@ Public Class KCalc
             Dim octstr As String = Oct(number)
             Dim ch As String
             Dim ch2 As String
-            For ction2 As Integer = 0 To octstr.Length - 1
+            For i As Integer = 0 To octstr.Length - 1
                 ' Convert oct to bin which is easy.
-                ch = octstr.Substring(ction2, 1)
+                ch = octstr.Substring(i, 1)
                 If ch = "0" Then
                     ch2 = "000"
                 ElseIf ch = "1" Then

@@ -8,24 +8,24 @@ Partial Class About
     End Sub
     Friend WithEvents license As System.Windows.Forms.Label
     Friend WithEvents OKButton As System.Windows.Forms.Button
-    Friend WithEvents Label1 As System.Windows.Forms.Label
+    Friend WithEvents title As System.Windows.Forms.Label
 
     'NOTE: The following procedure is required by the Windows Form Designer
     'It can be modified using the Windows Form Designer.  
     'Do not modify it using the code editor.
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
-        Me.Label1 = New System.Windows.Forms.Label
+        Me.title = New System.Windows.Forms.Label
         Me.license = New System.Windows.Forms.Label
         Me.OKButton = New System.Windows.Forms.Button
         '
-        'Label1
+        'title
         '
-        Me.Label1.Font = New System.Drawing.Font("Microsoft Sans Serif", 15.75!, System.Drawing.FontStyle.Regular)
-        Me.Label1.Location = New System.Drawing.Point(16, 24)
-        Me.Label1.Size = New System.Drawing.Size(200, 25)
-        Me.Label1.Text = "PlusCalc"
-        Me.Label1.TextAlign = System.Drawing.ContentAlignment.TopCenter
+        Me.title.Font = New System.Drawing.Font("Microsoft Sans Serif", 15.75!, System.Drawing.FontStyle.Regular)
+        Me.title.Location = New System.Drawing.Point(16, 24)
+        Me.title.Size = New System.Drawing.Size(200, 25)
+        Me.title.Text = "PlusCalc"
+        Me.title.TextAlign = System.Drawing.ContentAlignment.TopCenter
         '
         'license
         '
@@ -42,7 +42,7 @@ Partial Class About
         '
         Me.Controls.Add(Me.OKButton)
         Me.Controls.Add(Me.license)
-        Me.Controls.Add(Me.Label1)
+        Me.Controls.Add(Me.title)
         Me.Text = "About"
 
     End Sub

@@ -18,7 +18,7 @@ Partial Class KCalc
     Friend WithEvents lblBase As System.Windows.Forms.Label
     Friend WithEvents statusPanel As System.Windows.Forms.Panel
     Friend WithEvents funCatChooser As System.Windows.Forms.Panel
-    Friend WithEvents About As System.Windows.Forms.MenuItem
+    Friend WithEvents mnuAbout As System.Windows.Forms.MenuItem
     Friend WithEvents mnuCopy As System.Windows.Forms.MenuItem
     Private Sub InitializeComponent()
         Dim resources As System.Resources.ResourceManager = New System.Resources.ResourceManager(GetType(KCalc))
@@ -28,7 +28,7 @@ Partial Class KCalc
         Me.navigate = New System.Windows.Forms.Panel
         Me.keyPadChooser = New System.Windows.Forms.Panel
         Me.MainMenu = New System.Windows.Forms.MainMenu
-        Me.About = New System.Windows.Forms.MenuItem
+        Me.mnuAbout = New System.Windows.Forms.MenuItem
         Me.mnuCopy = New System.Windows.Forms.MenuItem
         Me.mathPanel = New System.Windows.Forms.Panel
         Me.statusPanel = New System.Windows.Forms.Panel
@@ -71,11 +71,11 @@ Partial Class KCalc
         'MainMenu
         '
         Me.MainMenu.MenuItems.Add(Me.mnuCopy)
-        Me.MainMenu.MenuItems.Add(Me.About)
+        Me.MainMenu.MenuItems.Add(Me.mnuAbout)
         '
-        'About
+        'mnuAbout
         '
-        Me.About.Text = "About"
+        Me.mnuAbout.Text = "About"
         '
         'mnuCopy
         '

@@ -681,7 +681,7 @@ Public Class KCalc
     End Sub
 
 
-    Private Sub About_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles About.Click
+    Private Sub mnuAbout_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuAbout.Click
         Dim frm As About = New About
         frm.ShowDialog()
     End Sub

@@ -186,7 +186,7 @@ Public Class KCalcTests
                                     dialog.OKButton.PerformClick()
                                 End Sub
         closer.Start()
-        k.About.PerformClick()
+        k.mnuAbout.PerformClick()
         Assert.Contains("donations are welcome", notice)
         Assert.Empty(Application.OpenForms.OfType(Of About)())
     End Sub
